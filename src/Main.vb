@@ -406,8 +406,8 @@ Public Class Main
 
     End Sub
     ''' <summary>
-    ''' Returns the text after the last backslash. path must contain a backslash, because with none
-    ''' the loop reaches Mid with a start of 0.
+    ''' Returns the text after the last backslash or IO.Path.DirectorySeparatorChar. path must contain
+    ''' one of them, because with none the loop reaches Mid with a start of 0.
     ''' </summary>
     Private Function FolderFromPath(ByVal path As String) As String
         Dim file As String = Nothing
@@ -415,7 +415,7 @@ Public Class Main
         Dim firstback As Boolean = False
         For counter = path.Length To 0 Step -1
             If Not firstback Then
-                If Mid(path, counter, 1) <> "\" Then
+                If Mid(path, counter, 1) <> "\" And Mid(path, counter, 1) <> IO.Path.DirectorySeparatorChar Then
                     file = file & Mid(path, counter, 1)
                 Else
                     firstback = True
