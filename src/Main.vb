@@ -97,7 +97,7 @@ Public Class Main
                 ' raw log name and, up to its first dot, the report folder.
                 srcroot(folderloop) = FolderFromPath(srcroot(folderloop)) 'change the path to folder name
                 Write("Processing '" & srcroot(folderloop) & "'")
-                CheckForConfig(srcroot(folderloop), txt_raw.Text & "\", "www." & srcroot(folderloop))
+                CheckForConfig(srcroot(folderloop), txt_raw.Text & IO.Path.DirectorySeparatorChar, "www." & srcroot(folderloop))
                 ' The loop runs on the UI thread, so the list is repainted between the long steps.
                 list_work.Refresh()
                 ' Only the first subfolder of each site is read as its log folder, so every site
