@@ -324,8 +324,9 @@ Public Class Main
         sIn.Write("exit" & Environment.NewLine)
         result = sOut.ReadToEnd()
 
-        If Not objProcess.HasExited Then
+        If Not objProcess.WaitForExit(10000) Then
             objProcess.Kill()
+            objProcess.WaitForExit()
         End If
 
         Write("Command thread exited at: " & objProcess.ExitTime() & ". Exit Code: " & objProcess.ExitCode())
