@@ -82,9 +82,9 @@ Public Class Main
         If Not Directory.Exists(txt_sourceroot.Text) Then goahead = False : MsgBox("Source root could not be found")
         If Not Directory.Exists(txt_raw.Text) Then goahead = False : MsgBox("Raw folder could not be found")
         If Not Directory.Exists(txt_reportroot.Text) Then goahead = False : MsgBox("Report folder could not be found")
-        If Not Directory.Exists(txt_cgibin.Text) Then goahead = False : MsgBox("Report folder could not be found")
-        If Not Directory.Exists(txt_perlpath.Text) Then goahead = False : MsgBox("Report folder could not be found")
-        If Not Directory.Exists(txt_archive.Text) And archiveday > 0 Then goahead = False : MsgBox("Report folder could not be found")
+        If Not Directory.Exists(txt_cgibin.Text) Then goahead = False : MsgBox("CGI-BIN folder could not be found")
+        If Not Directory.Exists(txt_perlpath.Text) Then goahead = False : MsgBox("PERL path could not be found")
+        If Not Directory.Exists(txt_archive.Text) And archiveday > 0 Then goahead = False : MsgBox("Archive folder could not be found")
 
         TidyFolder(txt_raw.Text, False)
 
