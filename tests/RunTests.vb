@@ -1,0 +1,120 @@
+''' <summary>
+''' Each test starts LogProcess.exe as a user does, in a new working folder that holds config.xml
+''' and the folders it names, with stubs/ on PATH, and reads what the run left on disk.
+''' </summary>
+Public Class RunTests
+    Implements IDisposable
+
+    Private ReadOnly bin As String = AppDomain.CurrentDomain.BaseDirectory
+    Private ReadOnly stubs As String = Path.GetFullPath(Path.Combine(bin, "../../../../stubs"))
+    Private ReadOnly dir As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
+    Private ReadOnly earlier As Date = Now.AddMonths(-1)
+
+    Public Sub New()
+        For Each folder As String In {"logs/example.com/W3SVC1", "logs/test.org/W3SVC2", "raw", "reports", "archive", "log-db", "cgi-bin"}
+            Directory.CreateDirectory(Path.Combine(dir, folder))
+        Next
+        File.Copy("/usr/lib/cgi-bin/awstats.pl", Path.Combine(dir, "cgi-bin/awstats.pl"))
+        File.Copy("/usr/share/awstats/tools/awstats_buildstaticpages.pl", Path.Combine(dir, "cgi-bin/awstats_buildstaticpages.pl"))
+        File.WriteAllText(Path.Combine(dir, "cgi-bin/awstats.prototype.conf"), "<<LOGFILE>>" & vbLf & "LogFormat=2" & vbLf & "<<DOMAIN>>" & vbLf & "DirData=""" & dir & "/log-db""" & vbLf)
+        ' Every log holds a record of last month before one of this month, so AWStats keeps both.
+        For Each log As String In {"logs/example.com/W3SVC1/ex1.log", "logs/example.com/W3SVC1/ex2.log", "logs/test.org/W3SVC2/ex1.log"}
+            File.WriteAllText(Path.Combine(dir, log), "#Fields: date time s-sitename s-ip cs-method cs-uri-stem cs-uri-query s-port cs-username c-ip cs(User-Agent) sc-status sc-substatus sc-win32-status" & vbLf &
+                earlier.ToString("yyyy-MM-dd") & " 00:00:01 W3SVC1 10.0.0.1 GET /index.html - 80 - 192.0.2.5 Mozilla/5.0 200 0 0" & vbLf &
+                Now.ToString("yyyy-MM-dd") & " 00:00:01 W3SVC1 10.0.0.1 GET /about.html - 80 - 192.0.2.6 Mozilla/5.0 200 0 0" & vbLf)
+        Next
+        File.WriteAllText(Path.Combine(dir, "logs/example.com/W3SVC1/notes.txt"), "not a log")
+        File.WriteAllText(Path.Combine(dir, "raw/stale.log"), "left from an earlier run")
+        WriteConfig(0)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Directory.Delete(dir, True)
+    End Sub
+
+    Private Sub WriteConfig(ByVal archiveday As Integer)
+        File.WriteAllText(Path.Combine(dir, "config.xml"), "<LogProcess><SourceRoot>" & dir & "/logs</SourceRoot><RawTemp>" & dir & "/raw</RawTemp><ReportRoot>" & dir & "/reports</ReportRoot><CGIBIN>" & dir & "/cgi-bin</CGIBIN><PERL>" & stubs & "</PERL><Archive day=""" & archiveday & """>" & dir & "/archive</Archive></LogProcess>")
+    End Sub
+
+    Private Sub Run(ByVal args As String)
+        Dim start As New ProcessStartInfo("mono", """" & Path.Combine(bin, "LogProcess.exe") & """ " & args)
+        start.WorkingDirectory = dir
+        start.UseShellExecute = False
+        start.EnvironmentVariables("PATH") = stubs & ":" & start.EnvironmentVariables("PATH")
+        start.EnvironmentVariables("MONO_IOMAP") = "all"
+        Using program As Process = Process.Start(start)
+            Assert.True(program.WaitForExit(60000), "LogProcess did not end")
+        End Using
+    End Sub
+
+    Private Function Read(ByVal name As String) As String
+        Return File.ReadAllText(Path.Combine(dir, name))
+    End Function
+
+    Private Function Names(ByVal folder As String) As String()
+        Return Directory.GetFiles(Path.Combine(dir, folder)).Select(Function(f) Path.GetFileName(f)).OrderBy(Function(f) f).ToArray()
+    End Function
+
+    <Fact>
+    Public Sub SilentRunProcessesEachSite()
+        Run("-s")
+
+        Dim config As String = Read("cgi-bin/awstats.example.com.conf")
+        Assert.Contains("LogFile=""" & dir & "/raw/example.com.log""", config)
+        Assert.Contains("SiteDomain=""www.example.com""", config)
+        Assert.True(File.Exists(Path.Combine(dir, "log-db/awstats" & Now.ToString("MMyyyy") & ".test.org.txt")))
+        Dim month As String = Now.Month & Now.Year
+        Assert.True(File.Exists(Path.Combine(dir, "reports/example", month, "awstats.example.com.html")))
+        Assert.Contains("<a href=""" & month & "/awstats.example.com.html"">", Read("reports/example/default.asp"))
+        Assert.False(Directory.Exists(Path.Combine(dir, "reports/example", earlier.ToString("MMyyyy"))), "without -h no earlier month is built")
+        Assert.Equal({"ex1.old", "ex2.old", "notes.txt"}, Names("logs/example.com/W3SVC1"))
+        Assert.Empty(Names("raw"))
+        Assert.Empty(Names("archive"))
+        Assert.Contains("Service Stopped Normally", Read("audit.log"))
+    End Sub
+
+    <Fact>
+    Public Sub HistoricRunBuildsEarlierMonths()
+        Run("-s -h")
+
+        Dim month As String = earlier.ToString("MMyyyy")
+        Assert.True(File.Exists(Path.Combine(dir, "reports/example", month, "awstats.example.com.html")))
+        Assert.Contains("<a href=""" & month & "/awstats.example.com.html"">" & earlier.ToString("MM") & "/" & earlier.Year & "</a>", Read("reports/example/default.asp"))
+    End Sub
+
+    <Fact>
+    Public Sub ArchiveDayMovesReadLogsToArchive()
+        WriteConfig(Now.Day)
+        Run("-s")
+
+        Assert.Equal({"ex1.log", "ex2.log"}, Names("archive/example.com"))
+        Assert.Equal({"ex1.log"}, Names("archive/test.org"))
+        Assert.Equal({"notes.txt"}, Names("logs/example.com/W3SVC1"))
+    End Sub
+
+    <Fact>
+    Public Sub WithoutConfigEndsAtOnce()
+        File.Delete(Path.Combine(dir, "config.xml"))
+        Run("")
+
+        Assert.False(File.Exists(Path.Combine(dir, "audit.log")))
+    End Sub
+
+    <Fact>
+    Public Sub ExistingSiteConfigIsKept()
+        File.WriteAllText(Path.Combine(dir, "cgi-bin/awstats.example.com.conf"), "# the site's own" & vbLf)
+        Run("-s")
+
+        Assert.Equal("# the site's own" & vbLf, Read("cgi-bin/awstats.example.com.conf"))
+        Assert.Contains("LogFile=", Read("cgi-bin/awstats.test.org.conf"))
+    End Sub
+
+    <Fact>
+    Public Sub MissingPrototypeIsReported()
+        File.Delete(Path.Combine(dir, "cgi-bin/awstats.prototype.conf"))
+        Run("-s")
+
+        Assert.Contains("ERR: Unable to locate prototype config, domain 'example.com' will not be parsed.", Read("audit.log"))
+        Assert.False(File.Exists(Path.Combine(dir, "cgi-bin/awstats.example.com.conf")))
+    End Sub
+End Class
