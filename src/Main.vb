@@ -76,63 +76,67 @@ Public Class Main
         Dim folderloop As Integer
 
         ' Write needs logw, so the audit log must be opened before any other step, and Write_Close
-        ' must end every run.
+        ' must end every run. A run that fails closes it too, so what was written is kept.
         Write_Open()
+        Try
+            If Not Directory.Exists(txt_sourceroot.Text) Then goahead = False : MsgBox("Source root could not be found")
+            If Not Directory.Exists(txt_raw.Text) Then goahead = False : MsgBox("Raw folder could not be found")
+            If Not Directory.Exists(txt_reportroot.Text) Then goahead = False : MsgBox("Report folder could not be found")
+            If Not Directory.Exists(txt_cgibin.Text) Then goahead = False : MsgBox("CGI-BIN folder could not be found")
+            If Not Directory.Exists(txt_perlpath.Text) Then goahead = False : MsgBox("PERL path could not be found")
+            If Not Directory.Exists(txt_archive.Text) And archiveday > 0 Then goahead = False : MsgBox("Archive folder could not be found")
 
-        If Not Directory.Exists(txt_sourceroot.Text) Then goahead = False : MsgBox("Source root could not be found")
-        If Not Directory.Exists(txt_raw.Text) Then goahead = False : MsgBox("Raw folder could not be found")
-        If Not Directory.Exists(txt_reportroot.Text) Then goahead = False : MsgBox("Report folder could not be found")
-        If Not Directory.Exists(txt_cgibin.Text) Then goahead = False : MsgBox("CGI-BIN folder could not be found")
-        If Not Directory.Exists(txt_perlpath.Text) Then goahead = False : MsgBox("PERL path could not be found")
-        If Not Directory.Exists(txt_archive.Text) And archiveday > 0 Then goahead = False : MsgBox("Archive folder could not be found")
+            If Directory.Exists(txt_raw.Text) Then TidyFolder(txt_raw.Text, False)
 
-        TidyFolder(txt_raw.Text, False)
+            If goahead Then
+                Write("Beginning process " & Now() & "...")
 
-        If goahead Then
-            Write("Beginning process " & Now() & "...")
+                srcroot = Directory.GetDirectories(txt_sourceroot.Text)
+                For folderloop = 0 To UBound(srcroot)
+                    ' The path becomes its last folder name. That name is the AWStats config name, the
+                    ' raw log name and, up to its first dot, the report folder.
+                    srcroot(folderloop) = FolderFromPath(srcroot(folderloop)) 'change the path to folder name
+                    Write("Processing '" & srcroot(folderloop) & "'")
+                    CheckForConfig(srcroot(folderloop), txt_raw.Text & IO.Path.DirectorySeparatorChar, "www." & srcroot(folderloop))
+                    ' The loop runs on the UI thread, so the list is repainted between the long steps.
+                    list_work.Refresh()
+                    ' Only the first subfolder of each site is read as its log folder, so every site
+                    ' folder must hold at least one subfolder.
+                    w3cfolder = Directory.GetDirectories(txt_sourceroot.Text & "\" & srcroot(folderloop))
 
-            srcroot = Directory.GetDirectories(txt_sourceroot.Text)
-            For folderloop = 0 To UBound(srcroot)
-                ' The path becomes its last folder name. That name is the AWStats config name, the
-                ' raw log name and, up to its first dot, the report folder.
-                srcroot(folderloop) = FolderFromPath(srcroot(folderloop)) 'change the path to folder name
-                Write("Processing '" & srcroot(folderloop) & "'")
-                CheckForConfig(srcroot(folderloop), txt_raw.Text & IO.Path.DirectorySeparatorChar, "www." & srcroot(folderloop))
-                ' The loop runs on the UI thread, so the list is repainted between the long steps.
-                list_work.Refresh()
-                ' Only the first subfolder of each site is read as its log folder, so every site
-                ' folder must hold at least one subfolder.
-                w3cfolder = Directory.GetDirectories(txt_sourceroot.Text & "\" & srcroot(folderloop))
+                    Write(" About to merge from '" & w3cfolder(0) & "' to '" & txt_raw.Text & "\" & srcroot(folderloop))
+                    MergeLogs(w3cfolder(0), txt_raw.Text & "\" & srcroot(folderloop) & ".log")
+                    list_work.Refresh()
 
-                Write(" About to merge from '" & w3cfolder(0) & "' to '" & txt_raw.Text & "\" & srcroot(folderloop))
-                MergeLogs(w3cfolder(0), txt_raw.Text & "\" & srcroot(folderloop) & ".log")
-                list_work.Refresh()
+                    ' The update must finish before the static pages are built, or the pages would
+                    ' miss the merged log.
+                    Write(DoCmd(txt_perlpath.Text & "\perl.exe " & txt_cgibin.Text & "\awstats.pl -config=" & srcroot(folderloop) & " -update"))
+                    list_work.Refresh()
+                    If Not Directory.Exists(txt_reportroot.Text & "\" & ReportName(txt_reportroot.Text, srcroot(folderloop))) Then
+                        Directory.CreateDirectory(txt_reportroot.Text & "\" & ReportName(txt_reportroot.Text, srcroot(folderloop)))
+                    End If
+                    Write(DoCmd(txt_perlpath.Text & "\perl.exe " & txt_cgibin.Text & "\awstats_buildstaticpages.pl -config=" & srcroot(folderloop) & " -dir=" & txt_reportroot.Text & "\" & ReportName(txt_reportroot.Text, srcroot(folderloop)) & "\ -awstatsprog=" & txt_cgibin.Text & "\awstats.pl"))
+                    If Not skiphistoric Then Report_OldReports(srcroot(folderloop))
+                    WriteIndexFile(txt_reportroot.Text, srcroot(folderloop))
 
-                ' The update must finish before the static pages are built, or the pages would
-                ' miss the merged log.
-                Write(DoCmd(txt_perlpath.Text & "\perl.exe " & txt_cgibin.Text & "\awstats.pl -config=" & srcroot(folderloop) & " -update"))
-                list_work.Refresh()
-                If Not Directory.Exists(txt_reportroot.Text & "\" & ReportName(txt_reportroot.Text, srcroot(folderloop))) Then
-                    Directory.CreateDirectory(txt_reportroot.Text & "\" & ReportName(txt_reportroot.Text, srcroot(folderloop)))
-                End If
-                Write(DoCmd(txt_perlpath.Text & "\perl.exe " & txt_cgibin.Text & "\awstats_buildstaticpages.pl -config=" & srcroot(folderloop) & " -dir=" & txt_reportroot.Text & "\" & ReportName(txt_reportroot.Text, srcroot(folderloop)) & "\ -awstatsprog=" & txt_cgibin.Text & "\awstats.pl"))
-                If Not skiphistoric Then Report_OldReports(srcroot(folderloop))
-                WriteIndexFile(txt_reportroot.Text, srcroot(folderloop))
+                    list_work.Refresh()
 
-                list_work.Refresh()
+                    ' Logs already read are renamed to .old, so the next merge skips them and
+                    ' ArchiveLogs can find them.
+                    TidyFolder(w3cfolder(0), True)
+                    list_work.TopIndex = list_work.Items.Count
+                Next
+            End If
 
-                ' Logs already read are renamed to .old, so the next merge skips them and
-                ' ArchiveLogs can find them.
-                TidyFolder(w3cfolder(0), True)
-                list_work.TopIndex = list_work.Items.Count
-            Next
-        End If
+            ' This runs even when a folder check failed, as long as the source root is there.
+            If archiveday = Now.Day And Directory.Exists(txt_sourceroot.Text) Then ArchiveLogs()
+            If Directory.Exists(txt_raw.Text) Then TidyFolder(txt_raw.Text, False)
 
-        ' This runs even when a folder check failed.
-        If archiveday = Now.Day Then ArchiveLogs()
-        TidyFolder(txt_raw.Text, False)
-
-        Write_Close()
+            Write_Close()
+        Catch
+            logw.Close()
+            Throw
+        End Try
     End Sub
     Private Sub Write_Open()
         logw = File.AppendText("audit.log")

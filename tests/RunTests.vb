@@ -43,8 +43,13 @@ Public Class RunTests
         start.EnvironmentVariables("PATH") = stubs & ":" & start.EnvironmentVariables("PATH")
         start.EnvironmentVariables("MONO_IOMAP") = "all"
         Using program As Process = Process.Start(start)
-            Assert.True(program.WaitForExit(60000), "LogProcess did not end")
+            For waited As Integer = 1 To 60
+                If program.WaitForExit(1000) Then Return
+                ' Answers a message box as a user clicks its OK.
+                Process.Start("xdotool", "key Return").WaitForExit()
+            Next
         End Using
+        Assert.Fail("LogProcess did not end")
     End Sub
 
     Private Function Read(ByVal name As String) As String
@@ -90,6 +95,26 @@ Public Class RunTests
         Assert.Equal({"ex1.log", "ex2.log"}, Names("archive/example.com"))
         Assert.Equal({"ex1.log"}, Names("archive/test.org"))
         Assert.Equal({"notes.txt"}, Names("logs/example.com/W3SVC1"))
+    End Sub
+
+    <Fact>
+    Public Sub MissingFoldersEndTheRunNormally()
+        Directory.Delete(Path.Combine(dir, "raw"), True)
+        Directory.Delete(Path.Combine(dir, "logs"), True)
+        WriteConfig(Now.Day)
+        Run("-s")
+
+        Assert.Contains("Service Stopped Normally", Read("audit.log"))
+    End Sub
+
+    <Fact>
+    Public Sub FailedRunKeepsItsAuditLog()
+        Directory.CreateDirectory(Path.Combine(dir, "logs/nosubfolder.net"))
+        Run("-s")
+
+        Dim audit As String = Read("audit.log")
+        Assert.Contains("Processing 'nosubfolder.net'", audit)
+        Assert.DoesNotContain("Service Stopped Normally", audit)
     End Sub
 
     <Fact>
