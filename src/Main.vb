@@ -110,12 +110,12 @@ Public Class Main
 
                     ' The update must finish before the static pages are built, or the pages would
                     ' miss the merged log.
-                    Write(DoCmd(txt_perlpath.Text & "\perl.exe " & txt_cgibin.Text & "\awstats.pl -config=" & srcroot(folderloop) & " -update"))
+                    Write(DoCmd("""" & txt_perlpath.Text & "\perl.exe"" """ & txt_cgibin.Text & "\awstats.pl"" -config=" & srcroot(folderloop) & " -update"))
                     list_work.Refresh()
                     If Not Directory.Exists(txt_reportroot.Text & "\" & ReportName(txt_reportroot.Text, srcroot(folderloop))) Then
                         Directory.CreateDirectory(txt_reportroot.Text & "\" & ReportName(txt_reportroot.Text, srcroot(folderloop)))
                     End If
-                    Write(DoCmd(txt_perlpath.Text & "\perl.exe " & txt_cgibin.Text & "\awstats_buildstaticpages.pl -config=" & srcroot(folderloop) & " -dir=" & txt_reportroot.Text & "\" & ReportName(txt_reportroot.Text, srcroot(folderloop)) & "\ -awstatsprog=" & txt_cgibin.Text & "\awstats.pl"))
+                    Write(DoCmd("""" & txt_perlpath.Text & "\perl.exe"" """ & txt_cgibin.Text & "\awstats_buildstaticpages.pl"" -config=" & srcroot(folderloop) & " -dir=""" & txt_reportroot.Text & "\" & ReportName(txt_reportroot.Text, srcroot(folderloop)) & """\ -awstatsprog=""" & txt_cgibin.Text & "\awstats.pl"""))
                     If Not skiphistoric Then Report_OldReports(srcroot(folderloop))
                     WriteIndexFile(txt_reportroot.Text, srcroot(folderloop))
 
@@ -291,7 +291,7 @@ Public Class Main
                 Write("   Passing over old month : " & Mid(FolderFromPath(logs(loopcount)), 8, 2))
                 If Not Directory.Exists(txt_reportroot.Text & "\" & domname & "\" & Mid(FolderFromPath(logs(loopcount)), 8, 6)) Then
                     Directory.CreateDirectory(txt_reportroot.Text & "\" & domname & "\" & Mid(FolderFromPath(logs(loopcount)), 8, 6))
-                    Write(DoCmd(txt_perlpath.Text & "\perl.exe " & txt_cgibin.Text & "\awstats_buildstaticpages.pl -config=" & dom & " -month=" & Mid(FolderFromPath(logs(loopcount)), 8, 2) & " -year=" & Mid(FolderFromPath(logs(loopcount)), 10, 4) & " -dir=" & txt_reportroot.Text & "\" & domname & "\" & Mid(FolderFromPath(logs(loopcount)), 8, 6) & " -awstatsprog=" & txt_cgibin.Text & "\awstats.pl"))
+                    Write(DoCmd("""" & txt_perlpath.Text & "\perl.exe"" """ & txt_cgibin.Text & "\awstats_buildstaticpages.pl"" -config=" & dom & " -month=" & Mid(FolderFromPath(logs(loopcount)), 8, 2) & " -year=" & Mid(FolderFromPath(logs(loopcount)), 10, 4) & " -dir=""" & txt_reportroot.Text & "\" & domname & "\" & Mid(FolderFromPath(logs(loopcount)), 8, 6) & """ -awstatsprog=""" & txt_cgibin.Text & "\awstats.pl"""))
                 End If
 
             End If

@@ -1,13 +1,14 @@
 ''' <summary>
 ''' Each test starts LogProcess.exe as a user does, in a new working folder that holds config.xml
-''' and the folders it names, with stubs/ on PATH, and reads what the run left on disk.
+''' and the folders it names, with stubs/ on PATH, and reads what the run left on disk. The folder's
+''' name holds a space, as a path under Program Files does.
 ''' </summary>
 Public Class RunTests
     Implements IDisposable
 
     Private ReadOnly bin As String = AppDomain.CurrentDomain.BaseDirectory
     Private ReadOnly stubs As String = Path.GetFullPath(Path.Combine(bin, "../../../../stubs"))
-    Private ReadOnly dir As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
+    Private ReadOnly dir As String = Path.Combine(Path.GetTempPath(), "LogProcess " & Path.GetRandomFileName())
     Private ReadOnly earlier As Date = Now.AddMonths(-1)
 
     Public Sub New()
