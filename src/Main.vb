@@ -326,6 +326,8 @@ Public Class Main
 
         sIn.Write(c & Environment.NewLine)
         sIn.Write("exit" & Environment.NewLine)
+        ' Standard error is read too, or a tool that fills its pipe would wait on it for ever.
+        sError.ReadToEndAsync()
         result = sOut.ReadToEnd()
 
         If Not objProcess.WaitForExit(10000) Then
