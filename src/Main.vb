@@ -199,8 +199,8 @@ Public Class Main
         End If
     End Sub
     ''' <summary>
-    ''' The raw file is truncated first. Every .log file is then appended in GetFiles order, and a
-    ''' file that cannot be opened is skipped and left in place.
+    ''' The raw file is truncated first. Every .log file is then appended in name order, so AWStats
+    ''' reads the records oldest first, and a file that cannot be opened is skipped and left in place.
     ''' </summary>
     Private Sub MergeLogs(ByVal iisfolder As String, ByVal rawfile As String)
 
@@ -215,6 +215,7 @@ Public Class Main
         Write("  - Raw file opened '" & rawfile & "'")
 
         files = Directory.GetFiles(iisfolder)
+        Array.Sort(files)
         For count = 0 To UBound(files)
             If Strings.Right(files(count), 4) = ".log" Then
                 Try
@@ -227,6 +228,7 @@ Public Class Main
                     Write("  -- File '" & files(count) & "' merged.")
                     FileClose(iismain)
                 Catch
+                    FileClose(iismain)
                     Write(" -- WARNING: Could not access " & files(count) & " - perhaps it's locked by IIS")
                 End Try
             End If

@@ -18,11 +18,12 @@ Public Class RunTests
         File.Copy("/usr/lib/cgi-bin/awstats.pl", Path.Combine(dir, "cgi-bin/awstats.pl"))
         File.Copy("/usr/share/awstats/tools/awstats_buildstaticpages.pl", Path.Combine(dir, "cgi-bin/awstats_buildstaticpages.pl"))
         File.WriteAllText(Path.Combine(dir, "cgi-bin/awstats.prototype.conf"), "<<LOGFILE>>" & vbLf & "LogFormat=2" & vbLf & "<<DOMAIN>>" & vbLf & "DirData=""" & dir & "/log-db""" & vbLf)
-        ' Every log holds a record of last month before one of this month, so AWStats keeps both.
-        For Each log As String In {"logs/example.com/W3SVC1/ex1.log", "logs/example.com/W3SVC1/ex2.log", "logs/test.org/W3SVC2/ex1.log"}
-            File.WriteAllText(Path.Combine(dir, log), "#Fields: date time s-sitename s-ip cs-method cs-uri-stem cs-uri-query s-port cs-username c-ip cs(User-Agent) sc-status sc-substatus sc-win32-status" & vbLf &
-                earlier.ToString("yyyy-MM-dd") & " 00:00:01 W3SVC1 10.0.0.1 GET /index.html - 80 - 192.0.2.5 Mozilla/5.0 200 0 0" & vbLf &
-                Now.ToString("yyyy-MM-dd") & " 00:00:01 W3SVC1 10.0.0.1 GET /about.html - 80 - 192.0.2.6 Mozilla/5.0 200 0 0" & vbLf)
+        ' AWStats drops a record older than one it has read, so last month's record in ex1.log is kept
+        ' only when the logs are merged in name order.
+        Dim logs As New Dictionary(Of String, Date) From {{"logs/example.com/W3SVC1/ex1.log", earlier}, {"logs/example.com/W3SVC1/ex2.log", Now}, {"logs/test.org/W3SVC2/ex1.log", Now}}
+        For Each log As KeyValuePair(Of String, Date) In logs
+            File.WriteAllText(Path.Combine(dir, log.Key), "#Fields: date time s-sitename s-ip cs-method cs-uri-stem cs-uri-query s-port cs-username c-ip cs(User-Agent) sc-status sc-substatus sc-win32-status" & vbLf &
+                log.Value.ToString("yyyy-MM-dd") & " 00:00:01 W3SVC1 10.0.0.1 GET /index.html - 80 - 192.0.2.5 Mozilla/5.0 200 0 0" & vbLf)
         Next
         File.WriteAllText(Path.Combine(dir, "logs/example.com/W3SVC1/notes.txt"), "not a log")
         File.WriteAllText(Path.Combine(dir, "raw/stale.log"), "left from an earlier run")
