@@ -238,12 +238,12 @@ Public Class Main
 
     End Sub
     ''' <summary>
-    ''' dom must contain a dot. The month is not padded, so month 3 gives "3" followed by the
-    ''' four-digit year and month 11 gives "11" followed by it. This call also creates the folder.
+    ''' dom must contain a dot. The month has two digits, as in Report_OldReports, so month 3 gives
+    ''' "03" followed by the four-digit year. This call also creates the folder.
     ''' </summary>
     Private Function ReportName(ByVal reppath As String, ByVal dom As String) As String
         Dim domname As String = Strings.Left(dom, InStr(dom, ".") - 1)
-        Dim n As String = Now.Month & Now.Year
+        Dim n As String = Format(Now.Month, "00") & Now.Year
 
         If Not Directory.Exists(reppath & "\" & domname & "\" & n) Then
             Directory.CreateDirectory(reppath & "\" & domname & "\" & n)

@@ -70,7 +70,7 @@ Public Class RunTests
         Assert.Contains("LogFile=""" & dir & "/raw/example.com.log""", config)
         Assert.Contains("SiteDomain=""www.example.com""", config)
         Assert.True(File.Exists(Path.Combine(dir, "log-db/awstats" & Now.ToString("MMyyyy") & ".test.org.txt")))
-        Dim month As String = Now.Month & Now.Year
+        Dim month As String = Now.ToString("MMyyyy")
         Assert.True(File.Exists(Path.Combine(dir, "reports/example", month, "awstats.example.com.html")))
         Assert.Contains("<a href=""" & month & "/awstats.example.com.html"">", Read("reports/example/default.asp"))
         Assert.False(Directory.Exists(Path.Combine(dir, "reports/example", earlier.ToString("MMyyyy"))), "without -h no earlier month is built")
